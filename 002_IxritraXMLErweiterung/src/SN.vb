@@ -1,0 +1,5 @@
+Public Class SN
+
+    Public Shared Property SN_TMP As String = ""
+
+End Class
