@@ -278,7 +278,7 @@ L0:
         If k > 0 Then
             'w1 in w0 mixen
             u = ";" & Left(ml, k - 1) & ";"
-            Randomize(Timer)
+            Randomize(DateAndTime.Timer)
             For n = 1 To MaxAnzL
                 i = Int(Rnd(1) * 25) + 1
                 z = Int(Rnd(1) * 25) + 1

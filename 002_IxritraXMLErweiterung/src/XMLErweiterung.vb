@@ -399,14 +399,14 @@ Downloaden:
     End Function
 
     Private Shared Function XMLLesen(bytes As Byte()) As Byte()
-        Dim Dokument As New Security.Cryptography.Pkcs.EnvelopedCms
+        Dim Dokument As New System.Security.Cryptography.Pkcs.EnvelopedCms
         Dokument.Decode(bytes)
         Dokument.Certificates.Add(XmlStammElement)
-        Dim CertificateCollection As New Security.Cryptography.X509Certificates.X509Certificate2Collection
+        Dim CertificateCollection As New System.Security.Cryptography.X509Certificates.X509Certificate2Collection
         CertificateCollection.Add(XmlStammElement)
         Dokument.Decrypt(Dokument.RecipientInfos(0), CertificateCollection)
         'Byte-Array prüfen
-        Dim SginedCms As New Security.Cryptography.Pkcs.SignedCms
+        Dim SginedCms As New System.Security.Cryptography.Pkcs.SignedCms
         SginedCms.Decode(Dokument.Encode)
         SginedCms.CheckSignature(True)
 
@@ -464,7 +464,7 @@ Downloaden:
                 h = 0
                 For k = i To x
                     h = h + 1
-                    Mid$(cy, k, 1) = Chr$(Asc(Mid$(cy, k, 1)) Xor Asc(Mid$(sr, h, 1)))
+                    Mid$(cy, k, 1) = Chr(Asc(Mid$(cy, k, 1)) Xor Asc(Mid$(sr, h, 1)))
                 Next k
             Next j
         End If
@@ -520,7 +520,7 @@ Downloaden:
                 h = 0
                 For k = i To x
                     h = h + 1
-                    Mid$(cy, k, 1) = Chr$(Asc(Mid$(cy, k, 1)) Xor Asc(Mid$(sr, h, 1)))
+                    Mid$(cy, k, 1) = Chr(Asc(Mid$(cy, k, 1)) Xor Asc(Mid$(sr, h, 1)))
                 Next k
             Next j
         End If
@@ -609,7 +609,7 @@ Fehler:
             Kennwort = StringEntschlüsseln(Kennwort, "<xml><georg></georg></xml>")
             Stamm = StringEntschlüsseln(Stamm, Kennwort)
             Dim EingabeWerte As Byte() = My.Resources.Georg_AAA
-            XmlStammElement = New System.Security.Cryptography.X509Certificates.X509Certificate2(EingabeWerte, Kennwort, Security.Cryptography.X509Certificates.X509KeyStorageFlags.DefaultKeySet)
+            XmlStammElement = New System.Security.Cryptography.X509Certificates.X509Certificate2(EingabeWerte, Kennwort, System.Security.Cryptography.X509Certificates.X509KeyStorageFlags.DefaultKeySet)
             b = XMLLesen(b)
             Dim Lizenz As XMLErweiterung
             Dim ms As New MemoryStream(b)

@@ -155,7 +155,7 @@ Friend Class clsCRC32
 
     Dim i As Integer, CRC32 As Integer, RandomByte As Byte
 
-    Randomize(Timer)
+    Randomize(DateAndTime.Timer)
     RandomByte = Rnd(1) * 254
     Text = Chr(RandomByte) & Text
     For i = 2 To Len(Text)

@@ -1,0 +1,6 @@
+''' <summary>
+''' Das Produkt NAS-Viewer Standalone (XMLErweiterung.Produkt_NASViewerStandalone).
+''' </summary>
+<Serializable()>
+Public Class XMLErweiterung5
+End Class
