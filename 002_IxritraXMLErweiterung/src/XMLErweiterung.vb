@@ -813,7 +813,7 @@ Fehler:
     End Property
     Private Shared Sub StartGSUSBHLW()
         Try
-            _gsusbhlw = New USBHardlockWaechterDienst(GSUSBHLWLaufwerk, GSUSBHLW_Port, "HARDLOCK_PASSWORD_PLACEHOLDER")
+            _gsusbhlw = New USBHardlockWaechterDienst(GSUSBHLWLaufwerk, GSUSBHLW_Port, "KENNUNG_PLATZHALTER")
             _gsusbhlw.Start(GEO8Erzwingen)
         Catch err As Exception
             Try
@@ -1572,7 +1572,7 @@ Fehler:
                         'Falls Port vorhanden ist
 
                         Dim Schlüssel As String
-                        Schlüssel = AktiverUSBHardlockWächter.getUSBSeriennummer("HARDLOCK_PASSWORD_PLACEHOLDER", "")
+                        Schlüssel = AktiverUSBHardlockWächter.getUSBSeriennummer("KENNUNG_PLATZHALTER", "")
                         Console.WriteLine("gefundene USB Seriennummer: " & Schlüssel)
                         If _USBHardlockWächterAktivieren = False Then
                             _AktiverUSBHardlockWächter = Nothing
@@ -1586,7 +1586,7 @@ Fehler:
                         'Falls kein Port vorhanden ist
                         Dim UsbHlW1 As New USBHardlockWaechter
                         Dim Schlüssel As String
-                        Schlüssel = UsbHlW1.getUSBSeriennummer("HARDLOCK_PASSWORD_PLACEHOLDER", "")
+                        Schlüssel = UsbHlW1.getUSBSeriennummer("KENNUNG_PLATZHALTER", "")
                         If Schlüssel.Length > 0 Then
                             Return GenerateHash(Schlüssel)
                         Else
@@ -1601,7 +1601,7 @@ Fehler:
                             'Falls Port vorhanden ist
 
                             Dim Schlüssel As String
-                            Schlüssel = AktiverUSBHardlockWächter.getServerSoftlockId(Produkt, "HARDLOCK_PASSWORD_PLACEHOLDER")
+                            Schlüssel = AktiverUSBHardlockWächter.getServerSoftlockId(Produkt, "KENNUNG_PLATZHALTER")
                             Log("gefundene Seriennummer: " & Schlüssel)
                             If _USBHardlockWächterAktivieren = False Then
                                 _AktiverUSBHardlockWächter = Nothing
@@ -1616,7 +1616,7 @@ Fehler:
                             Dim UsbHlW1 As New USBHardlockWaechter
 
                             Dim Schlüssel As String
-                            Schlüssel = UsbHlW1.getServerSoftlockId(Produkt, "HARDLOCK_PASSWORD_PLACEHOLDER")
+                            Schlüssel = UsbHlW1.getServerSoftlockId(Produkt, "KENNUNG_PLATZHALTER")
                             If Schlüssel.Length > 0 Then
                                 Return GenerateHash(Schlüssel)
                             Else

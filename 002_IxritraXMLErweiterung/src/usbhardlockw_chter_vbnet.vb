@@ -139,7 +139,7 @@ Public Class USBHardlockWaechterDienst
     Public Sub [Stop]()
         tmrBroadcast.Stop()
         Me._SN = String.Empty
-        ChannelServices.UnregisterChannel(Me._TcpChannel)
+        If _TcpChannel IsNot Nothing Then ChannelServices.UnregisterChannel(Me._TcpChannel)
     End Sub
 
     Private Sub tmrBroadcast_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrBroadcast.Elapsed
