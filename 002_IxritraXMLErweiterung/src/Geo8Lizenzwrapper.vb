@@ -466,6 +466,11 @@ Public Class Geo8Lizenzwrapper
     End Property
 
     Private Sub NeuenSoftlockbeantragen(ByRef gültig As Boolean)
+        If Not gültig Then
+            Using Frm As New frmSoftlockVersenden(Me.IxritraLizenz.Büroname, False)
+                Frm.ShowDialog()
+            End Using
+        End If
     End Sub
 
     Public Function Hardlock_Login() As Boolean
