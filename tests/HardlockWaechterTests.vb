@@ -1,33 +1,18 @@
 Imports System.IO
-Imports System.Net.Sockets
 Imports Ixritra.XML.Erweiterung.XMLErweiterung
 
 Public Class HardlockWaechterTests
 
-    Private Shared ReadOnly Dienstordner As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory,
-        "..", "..", "..", "..", "003_IxritraUSBHardlockServerDienst", "src", "bin", New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory).Parent.Name, "net48"))
-
-    Private Shared Function PortOffen(Port As Integer) As Boolean
-        Try
-            Using Verbindung As New TcpClient("127.0.0.1", Port)
-                Return True
-            End Using
-        Catch ex As SocketException
-            Return False
-        End Try
-    End Function
+    Private Shared ReadOnly Dienst As String = Path.Combine(Wurzel, "003_IxritraUSBHardlockServerDienst", "src", "bin", Konfiguration, "net48", "Ixritra USB Hardlock Server Dienst.exe")
 
     <Fact>
     Public Sub Dienst_unter_mono_service_meldet_Adresse_zaehlt_Plaetze_und_schliesst_Port()
         Dim Lizenz As New XMLErweiterung With {.Produkt = eProdukt.GEO8, .Identifikation = "Server-Softlock", .HardlockArt = HardlockArtEnum.GSServerSideSoftlock}
         Lizenz.DeviceID_bei_Softlockerstellung = "Server-Softlock"
         Dim Sperrdatei As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
-        Dim Dienst As Process = Process.Start("mono", "/usr/lib/mono/4.5/mono-service.exe -l:" & Sperrdatei & " -d:" & Path.GetTempPath() & " """ & Path.Combine(Dienstordner, "Ixritra USB Hardlock Server Dienst.exe") & """")
+        Dim Dienstprozess As Process = Process.Start("mono", "/usr/lib/mono/4.5/mono-service.exe -l:" & Sperrdatei & " -d:" & Path.GetTempPath() & " """ & Dienst & """")
         Try
-            Dim Start As Date = Now
-            Do Until PortOffen(6045) OrElse Now.Subtract(Start).TotalSeconds > 60
-                Threading.Thread.Sleep(500)
-            Loop
+            Assert.True(Warten(Function() PortOffen(6045), 60))
             ' the address the service broadcasts, and the one a client's INI file names
             Assert.Equal(My.Computer.Name & ":6045", New USBHardlockWaechter With {.INIPfad = "-"}.getHardlockServerAdresse())
             Dim Ini As String = Path.GetTempFileName()
@@ -42,16 +27,13 @@ Public Class HardlockWaechterTests
             Assert.Equal("PC-A", Wächter.getHardlockLogins(eSoftware.GEO).Single().Computername)
             Using Fenster As New frmZeigeAktiveLizenzen(Wächter)
                 Fenster.Show()
-                Do Until Fenster.lblAktiv.Text.Contains("PC-A") OrElse Now.Subtract(Start).TotalSeconds > 90
-                    Application.DoEvents()
-                Loop
-                Assert.Contains("PC-A", Fenster.lblAktiv.Text)
+                Assert.True(Warten(Function() Fenster.lblAktiv.Text.Contains("PC-A"), 10))
             End Using
             Assert.True(Wächter.Hardlock_Logout(A))
             Assert.Equal(USBHardlockWaechter.eLogin.Eingeloggt, Wächter.Hardlock_Login(B, "PC-B|Büro", eSoftware.GEO, 1))
         Finally
             Process.Start("kill", File.ReadAllText(Sperrdatei).Trim()).WaitForExit()
-            Dienst.WaitForExit(20000)
+            Dienstprozess.WaitForExit(20000)
         End Try
         Assert.False(PortOffen(6045))
     End Sub
