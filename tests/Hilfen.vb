@@ -44,7 +44,8 @@ Friend NotInheritable Class StandIn
     Public Sub New(Projekt As String, Port As Integer, Ordner As String)
         Dim Programm As String = Path.Combine(Wurzel, "stubs", Projekt, "bin", Konfiguration, "net10.0", Projekt & ".dll")
         Dim Start As New ProcessStartInfo("dotnet", $"""{Programm}"" {Port} ""{Environment.GetEnvironmentVariable("STANDIN_ZERTIFIKAT")}"" ""{Ordner}""") With {.UseShellExecute = False}
-        Start.EnvironmentVariables("OPENSSL_CONF") = Path.Combine(Wurzel, "stubs", Projekt, "openssl.cnf")
+        Dim OpenSsl As String = Path.Combine(Wurzel, "stubs", Projekt, "openssl.cnf")
+        If File.Exists(OpenSsl) Then Start.EnvironmentVariables("OPENSSL_CONF") = OpenSsl
         Prozess = Process.Start(Start)
         Assert.True(Warten(Function() PortOffen(Port), 30))
     End Sub
