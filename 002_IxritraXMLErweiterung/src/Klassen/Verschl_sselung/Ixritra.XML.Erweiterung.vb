@@ -21,8 +21,8 @@ Namespace Klassen.Verschlüsselung
         ''' </summary>
         Public Shared Function getAlsGSSignatur(ByVal privateKey As String, ByVal b() As Byte) As Byte()
             Dim sb As New System.Text.StringBuilder
-            sb.AppendLine("Wert=" & System.Convert.ToBase64String(b))
-            sb.AppendLine("Signatur=" & getSignaturAlsBase64(privateKey, b))
+            sb.Append("Wert=" & System.Convert.ToBase64String(b) & vbCrLf)
+            sb.Append("Signatur=" & getSignaturAlsBase64(privateKey, b) & vbCrLf)
             Return Encoding.UTF8.GetBytes(sb.ToString())
         End Function
 
