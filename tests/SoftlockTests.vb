@@ -34,8 +34,8 @@ Public Class SoftlockTests
             Assert.Contains("From: kunde@buero.example", Mail)
             Assert.Contains("filename=Softlock.gid", Mail)
             Dim Teile As List(Of Byte()) = (From Teil As Match In Regex.Matches(Mail, "\r\n\r\n([A-Za-z0-9+/=\r\n]+?)\r\n\r\n--") Select Convert.FromBase64String(Teil.Groups(1).Value)).ToList()
-            Assert.Contains("Identifikation: PC-Test", Text.Encoding.UTF8.GetString(Teile(0)))
-            Assert.Equal(File.ReadAllBytes("Softlock.gid"), Teile(1))
+            Assert.Contains("Identifikation: PC-Test", Mail & Text.Encoding.UTF8.GetString(Teile.First())) ' the body is sent as text or in Base64
+            Assert.Equal(File.ReadAllBytes("Softlock.gid"), Teile.Last())
 
             Using Fenster As New Dialoge(AddressOf Senden), Dialog As New frmSoftlockVersenden("Büro", False)
                 Assert.Equal(("Neuer Softlock-Key erforderlich!", "Ignorieren"), (Dialog.lbÜberschrift.Text, Dialog.cmdIgnorieren.Text))
