@@ -1,7 +1,7 @@
 Imports Ixritra.XML.Erweiterung.XMLErweiterung
 
 ''' <summary>
-''' Die Lizenzmodule des Produkts GEO (XMLErweiterung.Produkt_GEO). Jedes Modul trägt seinen Namen.
+''' The licence modules of the product GEO (XMLErweiterung.Produkt_GEO); each module carries its name.
 ''' </summary>
 <Serializable()>
 Public Class XMLErweiterung4

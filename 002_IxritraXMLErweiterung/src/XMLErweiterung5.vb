@@ -1,5 +1,5 @@
 ''' <summary>
-''' Das Produkt NAS-Viewer Standalone (XMLErweiterung.Produkt_NASViewerStandalone).
+''' The product NAS-Viewer Standalone (XMLErweiterung.Produkt_NASViewerStandalone).
 ''' </summary>
 <Serializable()>
 Public Class XMLErweiterung5

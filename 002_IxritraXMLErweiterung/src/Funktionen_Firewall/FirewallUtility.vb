@@ -11,7 +11,7 @@ Namespace Funktionen_Firewall
             Regel.Name = Name
             Regel.Protocol = 6 'TCP
             Regel.LocalPorts = Port.ToString()
-            Regel.Action = 1 'zulassen
+            Regel.Action = 1 'allow
             Regel.Enabled = True
             CreateObject("HNetCfg.FwPolicy2").Rules.Add(Regel)
         End Sub
