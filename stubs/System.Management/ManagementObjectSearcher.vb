@@ -88,9 +88,10 @@ Namespace System.Management
                 Dim Block As String = Echtpfad("/sys/class/block/" & Path.GetFileName(Echtpfad(Teile(0))))
                 Dim Platte As Integer = Namen.IndexOf(Path.GetFileName(Block))
                 Dim Partition As Integer = 0
-                If Platte < 0 AndAlso File.Exists(Path.Combine(Block, "partition")) Then
+                Dim Nummer As String = Lesen(Path.Combine(Block, "partition"))
+                If Platte < 0 AndAlso Nummer <> "" Then
                     Platte = Namen.IndexOf(Path.GetFileName(Path.GetDirectoryName(Block)))
-                    Partition = CInt(Lesen(Path.Combine(Block, "partition"))) - 1
+                    Partition = CInt(Nummer) - 1
                 End If
                 If Platte < 0 Then Continue For
                 Dim Zuordnung As New ManagementObject
