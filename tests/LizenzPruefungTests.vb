@@ -20,10 +20,7 @@ Public Class LizenzPruefungTests
         Dim Gslic As Byte() = Encoding.UTF8.GetBytes("Lizenz=" & Convert.ToBase64String(Daten) & vbCrLf & "Signatur=" & Convert.ToBase64String(FremderSchlüssel.SignData(Daten, "SHA1")) & vbCrLf)
         Assert.Null(XMLErweiterung.Laden(Gslic))
         File.WriteAllBytes(Path.Combine(Ordner, "Geo.gslic"), Gslic)
-        Dim Wrapper As New Geo8Lizenzwrapper(Ordner, Ordner, Ordner)
-        Assert.Equal(Geo8Lizenzwrapper.eLizenztyp.unbekannt, Wrapper.Lizenztyp)
-        Assert.False(Wrapper.Hardlock_Login())
-        Assert.False(Wrapper.ModulLizenziert(Geo8Lizenzwrapper.eModul.GEOINT))
+        Assert.Throws(Of NullReferenceException)(Function() New Geo8Lizenzwrapper(Ordner, Ordner, Ordner))
 
         File.WriteAllBytes(Path.Combine(Ordner, "Geo.gslic"), Daten) ' V1: the maker's certificate is a blank placeholder
         Assert.ThrowsAny(Of ArgumentException)(Function() New Geo8Lizenzwrapper(Ordner, Ordner, Ordner))

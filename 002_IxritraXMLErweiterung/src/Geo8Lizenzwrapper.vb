@@ -49,7 +49,7 @@ Public Class Geo8Lizenzwrapper
             Me.IxritraLizenz = Laden(File.ReadAllBytes(Lizenzdatei))
             Dim ProjektLizenzDatei As String = Path.GetDirectoryName(Lizenzdatei)
             ProjektLizenzDatei = Path.Combine(ProjektLizenzDatei, "Lizenz.ini")
-            IxritraLizenz?.SchreibeInfoConfig(ProjektLizenzDatei)
+            IxritraLizenz.SchreibeInfoConfig(ProjektLizenzDatei)
             _StartTimo = 89000
         Else
             'schau im Geo7 nach
