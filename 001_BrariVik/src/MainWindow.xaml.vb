@@ -212,6 +212,7 @@ Class MainWindow
 
             ' Waiting ensures the service is registered before it is started.
             p.WaitForExit()
+            If p.ExitCode <> 0 Then Throw New Exception("sc.exe create: Fehlercode " & p.ExitCode)
         End Using
 
     End Sub
