@@ -270,6 +270,7 @@ Imports System.Security.Cryptography
                     If HlStr.StartsWith("GsHlWaechter_ADR_") Then
 
                         HlStr = HlStr.Remove(0, "GsHlWaechter_ADR_".Length)
+                        sock.Close()
 
                         Return HlStr
 
@@ -279,6 +280,7 @@ Imports System.Security.Cryptography
                 End If
             Next
 
+            sock.Close()
             Return String.Empty
 
         End Function

@@ -404,7 +404,11 @@ Class IPHelper
 
         For Each Conn As IPHelper_Connection In [GetAllConnections]()
             If Conn.LocalEndPoint.Port = port AndAlso Conn.PID <> 0 Then
-                Dim p As Process = Process.GetProcessById(CType(Conn.PID, Integer))
+                Dim p As Process = Nothing
+                Try
+                    p = Process.GetProcessById(CType(Conn.PID, Integer))
+                Catch ex As ArgumentException
+                End Try
                 If p IsNot Nothing Then
                     result.Add(p)
                 End If
