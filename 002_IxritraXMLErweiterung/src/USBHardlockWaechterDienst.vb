@@ -15,7 +15,7 @@ Imports Ixritra.XML.Erweiterung.Funktionen_Firewall
 ''' <remarks>Benötigt genügend Rechte zum Einrichten einer Windows Firewall-Ausnahme.
 ''' Im Broadcast wird die Anwendung mit Netzwerkname und Portnummer angegeben.</remarks>
 Public Class USBHardlockWaechterDienst
-    Dim Port1 As Integer
+    Dim Port As Integer
     Dim root As String
     Private WithEvents tmrBroadcast As New System.Timers.Timer
 
@@ -25,7 +25,7 @@ Public Class USBHardlockWaechterDienst
 
     Public Sub New(ByVal ROOT As String, ByVal Port As Integer, ByVal Kennung As String)
         If Kennung = "KENNUNG_PLATZHALTER" Then
-            Me.Port1 = Port
+            Me.Port = Port
             tmrBroadcast.Interval = 2500
             Me.root = Path.GetPathRoot(ROOT)
         Else
@@ -51,12 +51,12 @@ Public Class USBHardlockWaechterDienst
 
             Try
                 XMLErweiterung.Log("Prüfe Firewall")
-                FirewallUtility.AddPortExceptionToVistaFirewall("IXRITRA USB Hardlock Treiber", Me.Port1)
+                FirewallUtility.AddPortExceptionToVistaFirewall("IXRITRA USB Hardlock Treiber", Me.Port)
                 FirewallUtility.AddPortExceptionToVistaFirewall("IXRITRA USB Hardlock Treiber", 8002)
             Catch ex As Exception
 
             End Try
-            XMLErweiterung.Log("Starte Netzwerk an Port: " & Port1.ToString)
+            XMLErweiterung.Log("Starte Netzwerk an Port: " & Port.ToString)
 
             Dim serverProv As New BinaryServerFormatterSinkProvider()
             Dim clientProv As New BinaryClientFormatterSinkProvider()
@@ -65,8 +65,8 @@ Public Class USBHardlockWaechterDienst
             Dim props As IDictionary = New Hashtable()
 
             'properties of sink that maintain communication  
-            props("port") = Me.Port1
-            props("name") = "TCP_" & Me.Port1.ToString
+            props("port") = Me.Port
+            props("name") = "TCP_" & Me.Port.ToString
             _TcpChannel = New TcpChannel(props, clientProv, serverProv)
 
 
@@ -82,7 +82,7 @@ Public Class USBHardlockWaechterDienst
                 XMLErweiterung.Log("FEHLER  RegisterWellKnownServiceType - Vorgang wird fortgeführt: " & exr.ToString)
             End Try
 
-            XMLErweiterung.Log("Hardlockwächter gestart, Port: " & Me.Port1.ToString)
+            XMLErweiterung.Log("Hardlockwächter gestart, Port: " & Me.Port.ToString)
             Dim HW As New USBHardlockWaechter
             Me._SN = HW.getUSBSeriennummer("KENNUNG_PLATZHALTER", Me.root)
             XMLErweiterung.Log("USB-Stick Seriennummer: " & Me._SN)
@@ -100,28 +100,28 @@ Public Class USBHardlockWaechterDienst
                     End If
                 End If
 
-                Dim PfadBezugGSUHH As String = Path.Combine(Directory.GetCurrentDirectory(), "INI")
-                If Directory.Exists(PfadBezugGSUHH) Then
-                    Dim PfadGSUHH As String = Path.Combine(Directory.GetCurrentDirectory(), "INI\GsUsbHlw.ini")
-                    Dim PF As String = "[GsUsbHlw]" & Environment.NewLine &
-                                        "GsUsbHlw=" & My.Computer.Name & ":" & Port1.ToString & Environment.NewLine &
+                Dim INIOrdner As String = Path.Combine(Directory.GetCurrentDirectory(), "INI")
+                If Directory.Exists(INIOrdner) Then
+                    Dim PfadGsUsbHlwINI As String = Path.Combine(Directory.GetCurrentDirectory(), "INI\GsUsbHlw.ini")
+                    Dim INIInhalt As String = "[GsUsbHlw]" & Environment.NewLine &
+                                        "GsUsbHlw=" & My.Computer.Name & ":" & Port.ToString & Environment.NewLine &
                                         "Pfad=" & Me.root & Environment.NewLine
 
 
-                    File.WriteAllText(PfadGSUHH, PF)
+                    File.WriteAllText(PfadGsUsbHlwINI, INIInhalt)
                 End If
                 Return True
             Else
                 If BroadcastErzwingen Then
                     tmrBroadcast.Start()
-                    Dim PfadBezugGSUHH As String = Path.Combine(Directory.GetCurrentDirectory(), "INI")
-                    If Directory.Exists(PfadBezugGSUHH) Then
-                        Dim PfadGSUHH As String = Path.Combine(Directory.GetCurrentDirectory(), "INI\GsUsbHlw.ini")
-                        Dim PF As String = "[GsUsbHlw]" & Environment.NewLine &
-                                            "GsUsbHlw=" & My.Computer.Name & ":" & Port1.ToString & Environment.NewLine &
+                    Dim INIOrdner As String = Path.Combine(Directory.GetCurrentDirectory(), "INI")
+                    If Directory.Exists(INIOrdner) Then
+                        Dim PfadGsUsbHlwINI As String = Path.Combine(Directory.GetCurrentDirectory(), "INI\GsUsbHlw.ini")
+                        Dim INIInhalt As String = "[GsUsbHlw]" & Environment.NewLine &
+                                            "GsUsbHlw=" & My.Computer.Name & ":" & Port.ToString & Environment.NewLine &
                                             "Pfad=" & Me.root & Environment.NewLine
 
-                        File.WriteAllText(PfadGSUHH, PF)
+                        File.WriteAllText(PfadGsUsbHlwINI, INIInhalt)
                     End If
                     Return True
                 Else
@@ -144,7 +144,7 @@ Public Class USBHardlockWaechterDienst
 
     Private Sub tmrBroadcast_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrBroadcast.Elapsed
         tmrBroadcast.Enabled = False
-        BroadCast.BroadCastSend(System.Text.Encoding.ASCII.GetBytes("GsHlWaechter_ADR_" & My.Computer.Name & ":" & Port1.ToString), 8002)
+        BroadCast.BroadCastSend(System.Text.Encoding.ASCII.GetBytes("GsHlWaechter_ADR_" & My.Computer.Name & ":" & Port.ToString), 8002)
         tmrBroadcast.Enabled = True
     End Sub
 
