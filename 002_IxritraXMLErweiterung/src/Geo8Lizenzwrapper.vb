@@ -445,10 +445,10 @@ Public Class Geo8Lizenzwrapper
 
     End Function
 
-    Private Function getModulInfo(Mod1 As LizenzModul, Mod2 As LizenzModul, Bezeichnung As String) As String
+    Private Function getModulInfo(NeuesModul As LizenzModul, AltesModul As LizenzModul, Bezeichnung As String) As String
         Dim Erg As String = ""
-        If Mod1.Anzahl - Mod2.Anzahl <> 0 Then
-            Erg = Erg + Bezeichnung + vbTab + vbTab + ":  " & Mod1.Anzahl & "x" & vbTab & "Dif.: " & (Mod1.Anzahl - Mod2.Anzahl) & vbNewLine
+        If NeuesModul.Anzahl - AltesModul.Anzahl <> 0 Then
+            Erg = Erg + Bezeichnung + vbTab + vbTab + ":  " & NeuesModul.Anzahl & "x" & vbTab & "Dif.: " & (NeuesModul.Anzahl - AltesModul.Anzahl) & vbNewLine
         End If
         Return Erg
     End Function
@@ -713,9 +713,7 @@ Public Class Geo8Lizenzwrapper
     End Function
 
     Private Function Entschlüsseln(Input As String) As String
-        Dim bytes() As Byte = Convert.FromBase64String(Input)
-        Dim res As String = System.Text.Encoding.ASCII.GetString(bytes)
-        Return res
+        Return System.Text.Encoding.ASCII.GetString(Convert.FromBase64String(Input))
     End Function
 #End Region
 
