@@ -45,7 +45,7 @@ Public Class frmAladinHardlockMeldung
 
             Try
                 wen_send.From = New System.Net.Mail.MailAddress("lizenzsupport@lizenz.example")
-            Catch ex4 As Exception
+            Catch ex As Exception
                 wen_send.From = New System.Net.Mail.MailAddress("lizenzsupport@lizenz.example")
             End Try
 
@@ -54,11 +54,11 @@ Public Class frmAladinHardlockMeldung
             wen_send.Body = "automatischer Softlock für Aladdin ablösung Büro: " & _Büroname
             wen_send.Attachments.Add(New Attachment(fi))
 
-            Dim smtp2 As New SmtpClient("smtp.strato.de", 587)
+            Dim smtp As New SmtpClient("smtp.strato.de", 587)
 
-            smtp2.Credentials = New NetworkCredential("lizenzsupport@lizenz.example", "<SMTP_PASSWORD>")
-            smtp2.EnableSsl = True
-            smtp2.Send(wen_send)
+            smtp.Credentials = New NetworkCredential("lizenzsupport@lizenz.example", "<SMTP_PASSWORD>")
+            smtp.EnableSsl = True
+            smtp.Send(wen_send)
         End If
     End Sub
 

@@ -13,7 +13,7 @@ Public Class frmLizenzUpdate_weich
     ''' <summary>
     ''' OK asks the caller to download, while Ignore means carry on.
     ''' </summary>
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInternetUpdate.Click
+    Private Sub btnInternetUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInternetUpdate.Click
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 

@@ -76,7 +76,7 @@ Public Class frmSoftlockVersenden
                 ' An empty or malformed address makes MailAddress throw, so the support address is
                 ' used as the sender instead.
                 wen_send.From = New System.Net.Mail.MailAddress(txtEMail.Text.Trim)
-            Catch ex4 As Exception
+            Catch ex As Exception
                 wen_send.From = New System.Net.Mail.MailAddress("support@lizenz.example")
             End Try
 
@@ -86,11 +86,11 @@ Public Class frmSoftlockVersenden
 
             wen_send.Attachments.Add(New Attachment(WenMem, "Softlock.gid"))
 
-            Dim smtp2 As New SmtpClient("smtp.strato.de", 587)
+            Dim smtp As New SmtpClient("smtp.strato.de", 587)
 
-            smtp2.Credentials = New Net.NetworkCredential("lizenzsupport@lizenz.example", "<SMTP_PASSWORD>")
-            smtp2.EnableSsl = True
-            smtp2.Send(wen_send)
+            smtp.Credentials = New Net.NetworkCredential("lizenzsupport@lizenz.example", "<SMTP_PASSWORD>")
+            smtp.EnableSsl = True
+            smtp.Send(wen_send)
 
             Return True
 

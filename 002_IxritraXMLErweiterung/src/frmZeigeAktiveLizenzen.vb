@@ -23,7 +23,6 @@ Friend Class frmZeigeAktiveLizenzen
     Private Sub tmrLizenzAktiv_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrLizenzAktiv.Tick
         If Not Wächter Is Nothing Then
             Dim Anmeldungen As List(Of Anmeldung) = Wächter.getHardlockLogins(eSoftware.GEO)
-            Dim out As String = ""
 
             'aktualisiere alle 1000ms
             If Anmeldungen.Count > 0 Then
