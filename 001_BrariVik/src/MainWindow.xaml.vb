@@ -33,14 +33,12 @@ Class MainWindow
     ''' gives E:.
     ''' </summary>
     Private Shared Function getValueInQuotes(ByVal inValue As String) As String
-        Dim returnString As String = ""
         Dim sPos As Integer = 0
         Dim ePos As Integer = 0
         'get substring betwen start and end quotes
         sPos = inValue.IndexOf("""")
         ePos = inValue.IndexOf("""", sPos + 1)
-        returnString = inValue.Substring(sPos + 1, ePos - sPos - 1)
-        Return returnString
+        Return inValue.Substring(sPos + 1, ePos - sPos - 1)
     End Function
 
     ''' <summary>
@@ -48,27 +46,26 @@ Class MainWindow
     ''' </summary>
     Private Function HardlockAngeschlossen() As Boolean
         Dim WMIPartitionquery As New System.Management.ManagementObjectSearcher("SELECT * FROM Win32_LogicalDiskToPartition")
-        Dim temp_devicenames() As String = Nothing
-        Dim temp_devicename As String
-        Dim temp_letter As String
-        Dim temp_Fehler As Boolean = False
+        Dim Partitionsangaben() As String = Nothing
+        Dim Laufwerk As String
+        Dim Plattennummer As String
 
         For Each WMIPartition As System.Management.ManagementObject In WMIPartitionquery.[Get]()
-            temp_devicenames = Nothing
-            temp_devicename = getValueInQuotes(WMIPartition("Dependent").ToString())
-            temp_devicenames = getValueInQuotes(WMIPartition("Antecedent").ToString()).Split(",")
+            Partitionsangaben = Nothing
+            Laufwerk = getValueInQuotes(WMIPartition("Dependent").ToString())
+            Partitionsangaben = getValueInQuotes(WMIPartition("Antecedent").ToString()).Split(",")
             ' The Antecedent value reads like "Disk #1, Partition #0", so removing the first six
             ' characters leaves the disk index 1.
-            temp_letter = temp_devicenames(0).Remove(0, 6).Trim
+            Plattennummer = Partitionsangaben(0).Remove(0, 6).Trim
 
             Dim diskquery As New System.Management.ManagementObjectSearcher("SELECT * FROM Win32_DiskDrive where InterfaceType='USB'")
             For Each disk As System.Management.ManagementObject In diskquery.[Get]()
 
                 ' The index must match the physical drive name, e.g. \\.\PHYSICALDRIVE1.
-                If disk("Name").ToString = "\\.\PHYSICALDRIVE" + temp_letter And disk("InterfaceType").ToString = "USB" Then
+                If disk("Name").ToString = "\\.\PHYSICALDRIVE" + Plattennummer And disk("InterfaceType").ToString = "USB" Then
                     ' Combining "E:" with a name gives "E:$GSUSBHLW$", a path relative to that
                     ' drive's current directory.
-                    Dim TextDateiName As String = IO.Path.Combine(temp_devicename, "$GSUSBHLW$")
+                    Dim TextDateiName As String = IO.Path.Combine(Laufwerk, "$GSUSBHLW$")
                     If IO.File.Exists(TextDateiName) Then
                         Return True
                     End If
@@ -84,7 +81,7 @@ Class MainWindow
 
 
     Private Sub Installieren()
-        Dim temp_Installationsordner As String = ""
+        Dim Installationsordner As String = ""
 
         ' Any exception here shows the error and ends the process, so no later step runs.
         Try
@@ -106,41 +103,41 @@ Class MainWindow
             End If
 
 
-            temp_Installationsordner = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "IXRITRA")
-            If IO.Directory.Exists(temp_Installationsordner) = False Then
-                IO.Directory.CreateDirectory(temp_Installationsordner)
+            Installationsordner = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "IXRITRA")
+            If IO.Directory.Exists(Installationsordner) = False Then
+                IO.Directory.CreateDirectory(Installationsordner)
             End If
-            temp_Installationsordner = IO.Path.Combine(temp_Installationsordner, "IXRITRA Hardlock")
+            Installationsordner = IO.Path.Combine(Installationsordner, "IXRITRA Hardlock")
 
-            Log("Installations-Verzeichnis: " + temp_Installationsordner)
+            Log("Installations-Verzeichnis: " + Installationsordner)
 
-            If IO.Directory.Exists(temp_Installationsordner) = False Then
-                IO.Directory.CreateDirectory(temp_Installationsordner)
+            If IO.Directory.Exists(Installationsordner) = False Then
+                IO.Directory.CreateDirectory(Installationsordner)
             End If
 
             Log("vorhandene Treiber werden gesucht und gestoppt...")
             System.Threading.Thread.Sleep(2000)
             ' The old service is removed only when its executable exists in the folder. The sleeps
             ' give the service manager time to stop and remove it.
-            DienstDeinstallieren(IO.Path.Combine(temp_Installationsordner, "Ixritra USB Hardlock Server Dienst.exe"))
+            DienstDeinstallieren(IO.Path.Combine(Installationsordner, "Ixritra USB Hardlock Server Dienst.exe"))
             Threading.Thread.Sleep(5000)
 
             Log("Installiere neue Hardlock-Treiber...")
 
             'alles was in installieren-Ordner ist löschen:
 
-            If IO.Directory.Exists(temp_Installationsordner) = True Then
+            If IO.Directory.Exists(Installationsordner) = True Then
                 ' Recursive delete leaves only the freshly unpacked resources in the folder.
-                IO.Directory.Delete(temp_Installationsordner, True)
+                IO.Directory.Delete(Installationsordner, True)
                 Threading.Thread.Sleep(100)
             End If
 
-            IO.Directory.CreateDirectory(temp_Installationsordner)
+            IO.Directory.CreateDirectory(Installationsordner)
 
             'files rein:
-            DateienKopieren(temp_Installationsordner)
+            DateienKopieren(Installationsordner)
             'dienst installieren
-            DienstInstallieren(IO.Path.Combine(temp_Installationsordner, "Ixritra USB Hardlock Server Dienst.exe"))
+            DienstInstallieren(IO.Path.Combine(Installationsordner, "Ixritra USB Hardlock Server Dienst.exe"))
 
             Log("Hardlock-Treiber wird installiert...")
 
@@ -148,7 +145,7 @@ Class MainWindow
             Service_Start_Stop("IXRITRA Hardlock", True)
 
         Catch ex As Exception
-            MsgBox(ex.ToString + vbCrLf + vbCrLf + temp_Installationsordner, MsgBoxStyle.OkOnly, "Hardlock-Treiber")
+            MsgBox(ex.ToString + vbCrLf + vbCrLf + Installationsordner, MsgBoxStyle.OkOnly, "Hardlock-Treiber")
             ' Killing the process here keeps the success message below from appearing after a
             ' failure.
             Process.GetCurrentProcess.Kill()
@@ -164,20 +161,20 @@ Class MainWindow
     End Sub
 
     Private Sub DateienKopieren(ByVal ZielOrdner As String)
-        Dim temp_Namen() As String
+        Dim Ressourcennamen() As String
         Dim currentAssembly As Reflection.Assembly
 
         currentAssembly = Reflection.Assembly.GetExecutingAssembly()
 
-        temp_Namen = currentAssembly.GetManifestResourceNames()
+        Ressourcennamen = currentAssembly.GetManifestResourceNames()
 
-        For Each I As String In temp_Namen
+        For Each Ressourcenname As String In Ressourcennamen
 
             ' The file name is the manifest resource name unchanged. The service executable must
             ' therefore be embedded under exactly the name used for the service path.
-            If I.ToLower.EndsWith(".dll") Or I.ToLower.EndsWith(".exe") Then
+            If Ressourcenname.ToLower.EndsWith(".dll") Or Ressourcenname.ToLower.EndsWith(".exe") Then
 
-                Using stream = currentAssembly.GetManifestResourceStream(I)
+                Using stream = currentAssembly.GetManifestResourceStream(Ressourcenname)
                     ' in ein Byte-Array umwandeln
                     Dim b As Byte() = New Byte(CInt(stream.Length - 1)) {}
                     ' A single Read is relied on to fill the whole buffer sized to the stream
@@ -185,7 +182,7 @@ Class MainWindow
                     stream.Read(b, 0, b.Length)
 
                     ' Dateiinhalt als Byte-Array auf die Festplatte schreiben
-                    IO.File.WriteAllBytes(System.IO.Path.Combine(ZielOrdner, I), b)
+                    IO.File.WriteAllBytes(System.IO.Path.Combine(ZielOrdner, Ressourcenname), b)
 
                 End Using
 
@@ -271,14 +268,14 @@ Class MainWindow
     ''' Start and Stop only request the change and do not wait for it; failures are shown, not
     ''' rethrown.
     ''' </summary>
-    Private Sub Service_Start_Stop(ByVal ServiceName As String, ByVal Status As Boolean)
+    Private Sub Service_Start_Stop(ByVal ServiceName As String, ByVal Starten As Boolean)
         Try
             Dim Services As ServiceController() = ServiceController.GetServices(".")
             Dim Counter As Integer
 
             For Counter = 0 To Services.Length - 1
                 If Services(Counter).ServiceName = ServiceName Then
-                    If Status Then
+                    If Starten Then
                         Services(Counter).Start()
                     Else
                         Services(Counter).Stop()
